@@ -1,0 +1,11 @@
+Module App
+    Public Const Version_H As String = "1"
+    Public Const Version_L As String = "02"
+    ''' <summary>
+    ''' Joined at compile time, so "1" and "02" give "1.02".
+    ''' </summary>
+    Public Const Version As String = Version_H + "." + Version_L
+    Public Const Name As String = "mibeNix"
+
+    Public lineType As Integer = 0
+End Module

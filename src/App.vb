@@ -8,4 +8,10 @@ Module App
     Public Const Name As String = "mibeNix"
 
     Public lineType As Integer = 0
+
+    <STAThread()> _
+    Public Sub Main()
+        Application.EnableVisualStyles()
+        Application.Run(New MainForm)
+    End Sub
 End Module

@@ -17,6 +17,7 @@ Public Class MainFormTests
 
     Private Shared Sub AssertShown(ByVal box As RichTextBox, ByVal line As String, ByVal description As String, ByVal color As Color)
         Assert.Equal(line & " " & description & Environment.NewLine, box.Text)
+        Assert.Equal(Color.Black.ToArgb(), ColorAt(box, 0).ToArgb())
         Assert.Equal(color.ToArgb(), ColorAt(box, line.Length + 1).ToArgb())
     End Sub
 
@@ -47,7 +48,6 @@ Public Class MainFormTests
     Public Sub CommandIsBlackToTheMarkerThenBlueWithItsDescription()
         Dim box = Show(Sent, "<2><35><10><1><28>cliente<3>")
         AssertShown(box, Sent, "CF Open", Color.Blue)
-        Assert.Equal(Color.Black.ToArgb(), ColorAt(box, 0).ToArgb())
         Assert.Equal(Color.Blue.ToArgb(), ColorAt(box, Sent.IndexOf("data sent")).ToArgb())
     End Sub
 
@@ -55,7 +55,6 @@ Public Class MainFormTests
     Public Sub ReplyIsGreenWithItsDescription()
         Dim box = Show(Received, "<2><128><3><28>0085<28><0><0><28><0><0><28><3>")
         AssertShown(box, Received, "Comando OK - Resultado exitoso", Color.Green)
-        Assert.Equal(Color.Black.ToArgb(), ColorAt(box, 0).ToArgb())
         Assert.Equal(Color.Green.ToArgb(), ColorAt(box, Received.IndexOf("data received")).ToArgb())
     End Sub
 

@@ -45,13 +45,13 @@ Public Class MainForm
                 End While
 
                 sr.Close()
+                Me.Text = "mibeNix v1.02 - " & OpenFileDialog.FileName
             Catch ex As Exception
                 MessageBox.Show("Cannot read file from disk. Original error: " & ex.Message)
                 tbxLogContent.Clear()
                 tbxLogContent.Enabled = False
+                Me.Text = "mibeNix v1.02"
             End Try
-
-            Me.Text = "mibeNix v1.02 - " & OpenFileDialog.FileName
         End If
     End Sub
 
@@ -74,9 +74,14 @@ Public Class MainForm
                 ' OpenFile creates the chosen file or overwrites it. Only the plain text is
                 ' written, so the colours are lost, and any edits typed into the box are saved
                 ' too.
-                Dim srw As New StreamWriter(saveFileDialog1.OpenFile())
-                srw.Write(tbxLogContent.Text)
-                srw.Close()
+                Try
+                    Using srw As New StreamWriter(saveFileDialog1.OpenFile())
+                        srw.Write(tbxLogContent.Text)
+                        srw.Close()
+                    End Using
+                Catch ex As Exception
+                    MessageBox.Show("Cannot write file to disk. Original error: " & ex.Message)
+                End Try
             End If
         Else
             MessageBox.Show("Please open a file first")

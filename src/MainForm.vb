@@ -6,7 +6,7 @@ Public Class MainForm
     Public cont2 As Integer = 0
     Public cont3 As Integer = 0
 
-    Private Sub LogViewForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MainForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Text = "mibeNix v1.02"
         ' Enabled also serves as the flag that a log is loaded, and Save checks it.
         tbxLogContent.Enabled = False

@@ -121,7 +121,6 @@ Public Class MainForm
     End Sub
 
     Public Sub ProcessCommand(ByVal commandText As String)
-        Dim commandStr As String = "" 'estilo real
         Dim commandAux As String = commandText
         Dim commandDesc As String = ""
         Try

@@ -125,12 +125,12 @@ Public Class MainForm
         Dim commandDesc As String = ""
         Try
             If String.IsNullOrEmpty(commandAux) Then
-                Call AddText("" & " Posible error en envio" & Environment.NewLine, Color.Red)
+                Call AddText(" Posible error en envio" & Environment.NewLine, Color.Red)
                 Exit Sub
             End If
 
             If Not commandAux.Contains("<2>") Then
-                Call AddText("" & " Posible error en envio" & Environment.NewLine, Color.Red)
+                Call AddText(" Posible error en envio" & Environment.NewLine, Color.Red)
                 Exit Sub
             End If
 
@@ -143,14 +143,14 @@ Public Class MainForm
             commandAux = commandAux.Substring(0, commandAux.IndexOf("<28>"))
             commandDesc = GetCommandDescription(commandAux, commandText)
             If String.IsNullOrEmpty(commandDesc) Then
-                Call AddText("" & " Comando desconocido" & Environment.NewLine, Color.Red)
+                Call AddText(" Comando desconocido" & Environment.NewLine, Color.Red)
                 Exit Sub
             Else
-                Call AddText("" & " " & commandDesc & Environment.NewLine, Color.Blue)
+                Call AddText(" " & commandDesc & Environment.NewLine, Color.Blue)
             End If
 
         Catch ex As Exception
-            Call AddText("" & " Error interpretando comando" & Environment.NewLine, Color.Orange)
+            Call AddText(" Error interpretando comando" & Environment.NewLine, Color.Orange)
         End Try
     End Sub
 
@@ -291,12 +291,12 @@ Public Class MainForm
 
         Try
             If String.IsNullOrEmpty(responseAux) Then
-                Call AddText("" & " Posible error en recepcion" & Environment.NewLine, Color.Red)
+                Call AddText(" Posible error en recepcion" & Environment.NewLine, Color.Red)
                 Exit Sub
             End If
 
             If Not responseAux.Contains("<2>") Then
-                Call AddText("" & " Posible error en recepcion" & Environment.NewLine, Color.Red)
+                Call AddText(" Posible error en recepcion" & Environment.NewLine, Color.Red)
                 Exit Sub
             End If
 
@@ -305,7 +305,7 @@ Public Class MainForm
             ' Only this exact string counts as an intermediate reply. Any text after it sends the
             ' line through the full parse below.
             If responseAux = "<2><128><3>0085" Then
-                Call AddText("" & " Respuesta intermedia" & Environment.NewLine, Color.Green)
+                Call AddText(" Respuesta intermedia" & Environment.NewLine, Color.Green)
                 Exit Sub
             End If
 
@@ -348,15 +348,15 @@ Public Class MainForm
             ' The status decides the verdict. A <0><0> status is shown green whatever the error
             ' code says. A <0><0> error code with any other status is shown orange, not red.
             If responseStatus = "<0><0>" Then
-                Call AddText("" & " Comando OK - " & errordesc & Environment.NewLine, Color.Green)
+                Call AddText(" Comando OK - " & errordesc & Environment.NewLine, Color.Green)
             ElseIf responseError = "<0><0>" Then 'Esto es trampa para sacar una categoria de errores que no siguen la norma
-                Call AddText("" & " Inconsistencia: Error en comando - " & errordesc & Environment.NewLine, Color.Orange)
+                Call AddText(" Inconsistencia: Error en comando - " & errordesc & Environment.NewLine, Color.Orange)
             Else
-                Call AddText("" & " Error en comando - " & errordesc & Environment.NewLine, Color.Red)
+                Call AddText(" Error en comando - " & errordesc & Environment.NewLine, Color.Red)
             End If
 
         Catch ex As Exception
-            Call AddText("" & " Error interpretando respuesta" & Environment.NewLine, Color.Orange)
+            Call AddText(" Error interpretando respuesta" & Environment.NewLine, Color.Orange)
         End Try
     End Sub
 

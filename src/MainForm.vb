@@ -326,22 +326,22 @@ Public Class MainForm
             ' After the third <28> the error code is two tokens, and a <27> in front of either
             ' token is dropped, so "<27><14><7>" gives "<14><7>". Only one <27> is skipped per
             ' token.
-            Dim aux1 As String = responseAux.Substring(0, responseAux.IndexOf(">") + 1) '<27>
+            Dim errorToken As String = responseAux.Substring(0, responseAux.IndexOf(">") + 1) '<27>
             responseAux = responseAux.Substring(responseAux.IndexOf(">") + 1) ' <14><7>       >
-            If aux1 = "<27>" Then
-                aux1 = responseAux.Substring(0, responseAux.IndexOf(">") + 1) '<14>
+            If errorToken = "<27>" Then
+                errorToken = responseAux.Substring(0, responseAux.IndexOf(">") + 1) '<14>
                 responseAux = responseAux.Substring(responseAux.IndexOf(">") + 1) ' <7>       >
             End If
-            responseError = aux1
+            responseError = errorToken
 
-            aux1 = responseAux.Substring(0, responseAux.IndexOf(">") + 1) '<7>
+            errorToken = responseAux.Substring(0, responseAux.IndexOf(">") + 1) '<7>
             responseAux = responseAux.Substring(responseAux.IndexOf(">") + 1) ' spaces y fin       >
-            If aux1 = "<27>" Then
-                aux1 = responseAux.Substring(0, responseAux.IndexOf(">") + 1) '<7>
+            If errorToken = "<27>" Then
+                errorToken = responseAux.Substring(0, responseAux.IndexOf(">") + 1) '<7>
                 responseAux = responseAux.Substring(responseAux.IndexOf(">") + 1) ' spaces y fin       >
             End If
 
-            responseError = responseError & aux1
+            responseError = responseError & errorToken
 
             errordesc = GetResponseDescription(responseError, responseText)
 

@@ -7,7 +7,7 @@ Public Class MainForm
     Public cont3 As Integer = 0
 
     Private Sub MainForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.Text = "mibeNix v1.02"
+        Me.Text = App.Name & " v" & App.Version
         ' Enabled also serves as the flag that a log is loaded, and Save checks it.
         tbxLogContent.Enabled = False
     End Sub
@@ -45,12 +45,12 @@ Public Class MainForm
                 End While
 
                 sr.Close()
-                Me.Text = "mibeNix v1.02 - " & OpenFileDialog.FileName
+                Me.Text = App.Name & " v" & App.Version & " - " & OpenFileDialog.FileName
             Catch ex As Exception
                 MessageBox.Show("Cannot read file from disk. Original error: " & ex.Message)
                 tbxLogContent.Clear()
                 tbxLogContent.Enabled = False
-                Me.Text = "mibeNix v1.02"
+                Me.Text = App.Name & " v" & App.Version
             End Try
         End If
     End Sub
